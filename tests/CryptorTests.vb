@@ -1,0 +1,71 @@
+Imports Cryptor
+Imports System.IO
+Imports System.Windows.Forms
+Imports Xunit
+
+Public Class CryptorTests
+    Shared password, said As String, tick As Boolean, ticks As Integer
+
+    ' Plays the user: fills in and clicks; closes error boxes, and the window after 3 s
+    Shared Sub Answer(sender As Object, e As EventArgs)
+        ticks += 1
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+            Dim frm = TryCast(f, frmSimpleFile)
+            If frm Is Nothing Then
+                said &= "|" & f.Text
+                f.Close()
+            ElseIf ticks = 1 Then
+                said &= DirectCast(frm.AcceptButton, Button).Text
+                frm.Controls(0).Text = password
+                frm.chkFilenameEnc.Checked = tick
+                frm.AcceptButton.PerformClick()
+            ElseIf ticks = 30 Then
+                said &= "|open"
+                frm.Close()
+            End If
+        Next
+    End Sub
+
+    Shared Function Run(pass As String, ParamArray args() As String) As String
+        password = pass : said = "" : ticks = 0
+        Using timer As New Timer With {.Enabled = True}
+            AddHandler timer.Tick, AddressOf Answer
+            CryptorMain.Main(args)
+        End Using
+        Return said
+    End Function
+
+    <Fact>
+    Sub EncryptsWithHiddenNameAndDecryptsOnlyWithItsPassword()
+        Dim dir = Directory.CreateDirectory(Path.GetTempFileName() & "d").FullName, plain = dir & "/a.txt"
+        File.WriteAllText(plain, "secret")
+        tick = True
+        Assert.Equal("Encrypt", Run("pw", plain))
+        File.Delete(plain)
+        tick = False
+        Dim enc = Directory.GetFiles(dir).Single()
+        Assert.DoesNotContain("a.txt", enc)
+        Assert.Equal("Decrypt|Error|open", Run("no", enc))
+        Assert.Single(Directory.GetFiles(dir))
+        Assert.Equal("Decrypt", Run("pw", enc))
+        Assert.Equal("secret", File.ReadAllText(plain))
+    End Sub
+
+    <Fact>
+    Sub ModeFlagOverridesExtensionOrShowsUsage()
+        Dim enc = Path.GetTempFileName() & ".enc"
+        File.WriteAllText(enc, "x")
+        Assert.Equal("Encrypt", Run("pw", enc, "1"))
+        Assert.True(File.Exists(enc & ".enc"))
+        Assert.StartsWith("Decrypt", Run("pw", Path.GetTempFileName(), "0"))
+        Assert.Equal("|Error", Run("pw", enc, "x"))
+    End Sub
+
+    <Fact>
+    Sub MissingFileHasNoLongNameAndShowsError()
+        Dim name = Path.GetTempFileName()
+        Assert.Equal(name, CryptorMain.GetLongName(name))
+        Assert.Equal("", CryptorMain.GetLongName(name & "x"))
+        Assert.Equal("|Error", Run("pw", name & "x"))
+    End Sub
+End Class
