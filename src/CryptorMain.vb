@@ -73,7 +73,7 @@ Public Class CryptorMain
     Public Shared Function IsRunningXP() As Boolean
         Dim osInfo As OperatingSystem = Environment.OSVersion
 
-        If osInfo.Version.Major < 5 OrElse osInfo.Version.Minor < 1 Then
+        If osInfo.Version < New Version(5, 1) Then
             Return False
         Else
             Return True
