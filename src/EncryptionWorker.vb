@@ -14,7 +14,6 @@ Public Class EncryptionWorker
         FilenameEnc = bFilenameEnc
     End Sub
 
-    ' e.Argument is the password
     Protected Overrides Sub OnDoWork(ByVal e As DoWorkEventArgs)
         Dim salt(15) As Byte
         Dim sDir As String = Path.GetDirectoryName(sFileName)
