@@ -33,7 +33,7 @@ Public Class CryptorMain
         Dim frmFile As New frmSimpleFile
 
         '--- Try to read in filename
-        inputFileName = GetLongName(args(0))
+        inputFileName = GetLongName(If(args.Length > 0, args(0), ""))
         If Not File.Exists(inputFileName) Then
             MessageBox.Show("The file '" & inputFileName & "' does not exist", _
                             "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)

@@ -66,5 +66,6 @@ Public Class CryptorTests
         Assert.Equal(name, CryptorMain.GetLongName(name))
         Assert.Equal("", CryptorMain.GetLongName(name & "x"))
         Assert.Equal("|Error", Run("pw", name & "x"))
+        Assert.Equal("|Error", Run("pw"))
     End Sub
 End Class
