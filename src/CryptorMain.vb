@@ -96,7 +96,7 @@ Public Class CryptorMain
         Dim retvalue As Long
 
         ' Preallocated buffer the API writes into; its length is passed as the character count.
-        sPath = Space(255)
+        sPath = Space(260)
 
         lability = Len(sPath)
 
