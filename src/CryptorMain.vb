@@ -5,7 +5,7 @@ Imports System.Threading
 
 
 Public Class CryptorMain
-    Public Declare Function GetLongPathName Lib "kernel32" Alias "GetLongPathNameA" (ByVal lpszShortPath As String, ByVal lpszLongPath As String, ByVal cchBuffer As Integer) As Integer
+    Public Declare Unicode Function GetLongPathName Lib "kernel32" Alias "GetLongPathNameW" (ByVal lpszShortPath As String, ByVal lpszLongPath As String, ByVal cchBuffer As Integer) As Integer
 
     Private Shared bEncrypt As Boolean = True
 

@@ -37,14 +37,14 @@ Public Class CryptorTests
 
     <Fact>
     Sub EncryptsWithHiddenNameAndDecryptsOnlyWithItsPassword()
-        Dim dir = Directory.CreateDirectory(Path.GetTempFileName() & "d").FullName, plain = dir & "/a.txt"
+        Dim dir = Directory.CreateDirectory(Path.GetTempFileName() & "d").FullName, plain = dir & "/é.txt"
         File.WriteAllText(plain, "secret")
         tick = True
         Assert.Equal("Encrypt", Run("pw", plain))
         File.Delete(plain)
         tick = False
         Dim enc = Directory.GetFiles(dir).Single()
-        Assert.DoesNotContain("a.txt", enc)
+        Assert.DoesNotContain("é.txt", enc)
         Assert.Equal("Decrypt|Error|open", Run("no", enc))
         Assert.Single(Directory.GetFiles(dir))
         Assert.Equal("Decrypt", Run("pw", enc))
