@@ -92,15 +92,12 @@ Public Class CryptorMain
 
     Public Shared Function GetLongName(ByVal sShortFileName As String) As String
         Dim sPath As String
-        Dim lability As Integer
         Dim retvalue As Long
 
         ' Preallocated buffer the API writes into; its length is passed as the character count.
         sPath = Space(260)
 
-        lability = Len(sPath)
-
-        retvalue = GetLongPathName(sShortFileName, sPath, lability)
+        retvalue = GetLongPathName(sShortFileName, sPath, Len(sPath))
 
         ' The API returns the path length, so this trims the padding; on failure it returns 0,
         ' giving an empty name that fails the File.Exists check.
