@@ -23,7 +23,7 @@ Public Class EncryptionWorker
             If Encrypt Then
                 RandomNumberGenerator.Create().GetBytes(salt)
             Else
-                input.Read(salt, 0, 16)
+                input.Read(salt, 0, salt.Length)
             End If
             Dim keyGen As New Rfc2898DeriveBytes(CStr(e.Argument), salt)
             Dim aes As New RijndaelManaged With {.Key = keyGen.GetBytes(32), .IV = keyGen.GetBytes(16)}
@@ -31,7 +31,7 @@ Public Class EncryptionWorker
             If Encrypt Then
                 Dim outName As String = If(FilenameEnc, Path.GetRandomFileName(), Path.GetFileName(sFileName)) & ".enc"
                 Using output As FileStream = File.Create(Path.Combine(sDir, outName))
-                    output.Write(salt, 0, 16)
+                    output.Write(salt, 0, salt.Length)
                     Using cs As New CryptoStream(output, aes.CreateEncryptor(), CryptoStreamMode.Write)
                         Dim writer As New BinaryWriter(cs)
                         writer.Write(salt)
@@ -42,7 +42,7 @@ Public Class EncryptionWorker
             Else
                 '--- Not disposed: on a wrong password that would end the decryption and hide the error
                 Dim reader As New BinaryReader(New CryptoStream(input, aes.CreateDecryptor(), CryptoStreamMode.Read))
-                If Not reader.ReadBytes(16).SequenceEqual(salt) Then Throw New CryptographicException("Wrong password")
+                If Not reader.ReadBytes(salt.Length).SequenceEqual(salt) Then Throw New CryptographicException("Wrong password")
                 Using output As FileStream = File.Create(Path.Combine(sDir, reader.ReadString()))
                     reader.BaseStream.CopyTo(output)
                 End Using
