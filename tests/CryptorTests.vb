@@ -4,7 +4,7 @@ Imports System.Windows.Forms
 Imports Xunit
 
 Public Class CryptorTests
-    Shared password, said As String, tick As Boolean, ticks As Integer
+    Shared password, said As String, filenameEnc As Boolean, ticks As Integer
 
     ' Plays the user
     Shared Sub Answer(sender As Object, e As EventArgs)
@@ -17,7 +17,7 @@ Public Class CryptorTests
             ElseIf ticks = 1 Then
                 said &= DirectCast(frm.AcceptButton, Button).Text
                 frm.Controls(0).Text = password
-                frm.chkFilenameEnc.Checked = tick
+                frm.chkFilenameEnc.Checked = filenameEnc
                 frm.AcceptButton.PerformClick()
             ElseIf ticks = 30 Then
                 said &= "|open"
@@ -39,10 +39,10 @@ Public Class CryptorTests
     Sub EncryptsWithHiddenNameAndDecryptsOnlyWithItsPassword()
         Dim dir = Directory.CreateDirectory(Path.GetTempFileName() & "d").FullName, plain = dir & "/é.txt"
         File.WriteAllText(plain, "secret")
-        tick = True
+        filenameEnc = True
         Assert.Equal("Encrypt", Run("pw", plain))
         File.Delete(plain)
-        tick = False
+        filenameEnc = False
         Dim enc = Directory.GetFiles(dir).Single()
         Assert.DoesNotContain("é.txt", enc)
         Assert.Equal("Decrypt|Error|open", Run("no", enc))
